@@ -9,7 +9,8 @@ run=tests/bin/run
 rm -rf "$run" && mkdir -p "$run"
 /usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:25 > "$run/smtp.log" 2>&1 &
 smtp=$!
-mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 14330 Company=tests/company.sql > "$run/sqlserver.log" 2>&1 &
+mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 14330 Company=src/schema.sql Company=tests/company.sql oacs=src/schema.sql oacs=tests/oacs.sql \
+  RMCS=tests/rmcs.sql Empty=src/schema.sql > "$run/sqlserver.log" 2>&1 &
 sql=$!
 trap 'kill $smtp $sql 2>/dev/null' EXIT
 for i in $(seq 100); do grep -q ready "$run/sqlserver.log" && break; sleep 0.2; done

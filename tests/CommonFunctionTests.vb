@@ -19,3 +19,27 @@ Public Class CommonFunctionTests
         Assert.Equal("20250228", page.returnEndDateString("2024-02-01"))
     End Sub
 End Class
+
+Public Class CommonFunctionDatabaseTests
+    <Fact>
+    Public Sub ReturnsTheSaleReportOfAnInvoice()
+        Dim page = PageHost.Open(Of CommonFunction)("Company")
+        Dim lines = page.ReturnData("Acme Traders", "S-1", "2", "1", "print").Tables(0)
+        Assert.Equal("Acme Traders S-1 Pencil 50|Acme Traders S-1 Eraser 10", String.Join("|", lines.Rows.Cast(Of DataRow)().Select(Function(row) row("CompanyName") & " " & row("InvoiceNo") & " " & row("ItemName") & " " & row("Amount"))))
+        Assert.Null(PageHost.Open(Of CommonFunction)("NoReportHere").ReturnData("Acme Traders", "S-1", "2", "1", "print"))
+    End Sub
+
+    <Fact>
+    Public Sub WritesAnAmountInWords()
+        Dim page = PageHost.Open(Of CommonFunction)("Company")
+        Assert.Equal("One Thousand Two Hundred Thirty Four And 50/100", page.Return_Words("1234.5"))
+    End Sub
+
+    <Fact>
+    Public Sub IssuesInvoiceNumbers()
+        Dim page = PageHost.Open(Of CommonFunction)("Company")
+        Assert.Equal("INV-42", page.Return_InvoiceNo(2, "create"))
+        Assert.Equal("INV-42", page.Return_InvoiceNo(2, "view"))
+        Assert.Null(page.Return_InvoiceNo(9, "create"))
+    End Sub
+End Class

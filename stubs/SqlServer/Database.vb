@@ -43,7 +43,7 @@ Public Class Database
     ''' one fails. variables holds the parameters by name without "@".</summary>
     Public Function RunBatch(ByVal sql As String, ByVal variables As Dictionary(Of String, Object)) As List(Of Result)
         Dim results As New List(Of Result)
-        Dim create = Regex.Match(sql, "^\s*CREATE\s+PROC(?:EDURE)?\s+(?:dbo\.)?\[?(\w+)\]?(.*?)\bAS\b(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Dim create = Regex.Match(sql, "^(?:\s*--[^\n]*\n)*\s*CREATE\s+PROC(?:EDURE)?\s+(?:dbo\.)?\[?(\w+)\]?(.*?)\bAS\b(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If create.Success Then
             Dim kept As New Procedure With {.Body = create.Groups(3).Value}
             For Each parameter As Match In Regex.Matches(create.Groups(2).Value, "@(\w+)")
