@@ -1,10 +1,11 @@
 #!/usr/bin/env bash
-# Builds src/, stubs/ and tests/, starts the SMTP server on 127.0.0.1:25 and the SQL Server stand-in
+# Builds src/, stubs/, example/ and tests/, starts the SMTP server on 127.0.0.1:25 and the SQL Server stand-in
 # on 127.0.0.1:14330 with the tests' databases, then runs the tests under mono.
 set -u
 cd "$(dirname "$0")"
 dotnet build tests/CommonFiles.Tests.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
+dotnet build example/Example.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
 run=tests/bin/run
 rm -rf "$run" && mkdir -p "$run"
 /usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:25 > "$run/smtp.log" 2>&1 &
