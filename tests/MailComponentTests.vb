@@ -1,7 +1,6 @@
 Imports System.Collections.Specialized
 Imports System.Configuration
 Imports System.IO
-Imports System.Threading
 Imports Xunit
 
 Public Class MailComponentTests
@@ -16,12 +15,6 @@ Public Class MailComponentTests
         Return mail
     End Function
 
-    ''' <summary>What the SMTP server that the test command started has printed so far.</summary>
-    Private Function Received() As String
-        Thread.Sleep(500)
-        Return File.ReadAllText(Environment.GetEnvironmentVariable("SMTP_LOG"))
-    End Function
-
     <Fact>
     Public Sub SendsAMailWithItsAttachment()
         Dim subject = "Invoice " & Guid.NewGuid().ToString()
@@ -29,7 +22,8 @@ Public Class MailComponentTests
         mail.SendMail()
         Assert.Equal("True", mail.MailSuccess)
         Assert.Equal("", mail.MailError)
-        Dim log = Received()
+        ' What the SMTP server that the test command started has printed.
+        Dim log = File.ReadAllText(Environment.GetEnvironmentVariable("SMTP_LOG"))
         Assert.Contains("Subject: " & subject, log)
         Assert.Contains("invoice.txt", log)
     End Sub
