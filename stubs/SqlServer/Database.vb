@@ -27,6 +27,7 @@ Public Class Database
     Private Shared ReadOnly Procedures As New Dictionary(Of String, Procedure)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly name As String
     Private ReadOnly connection As SqliteConnection
+    Private ReadOnly attached As New HashSet(Of String)
 
     Public Sub New(ByVal databaseName As String)
         name = If(databaseName = "", "master", databaseName).ToLowerInvariant()
@@ -135,17 +136,12 @@ Public Class Database
     Private Function OtherDatabase(ByVal reference As Match) As String
         Dim other = reference.Groups(1).Value.ToLowerInvariant()
         If other = name Then Return ""
-        Using list As New SqliteCommand("PRAGMA database_list", connection)
-            Using reader = list.ExecuteReader()
-                While reader.Read()
-                    If reader.GetString(1) = other Then Return other & "."
-                End While
+        If attached.Add(other) Then
+            Using attach As New SqliteCommand("ATTACH DATABASE @file AS " & other, connection)
+                attach.Parameters.AddWithValue("@file", FileOf(other))
+                attach.ExecuteNonQuery()
             End Using
-        End Using
-        Using attach As New SqliteCommand("ATTACH DATABASE @file AS " & other, connection)
-            attach.Parameters.AddWithValue("@file", FileOf(other))
-            attach.ExecuteNonQuery()
-        End Using
+        End If
         Return other & "."
     End Function
 End Class
