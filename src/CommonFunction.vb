@@ -42,6 +42,7 @@ Public Class CommonFunction
         If drw.Read() Then
             c = drw.Item(0).ToString()
         End If
+        drw.Close()
         Return c
     End Function
 
@@ -51,20 +52,17 @@ Public Class CommonFunction
         Dim ldrstr As SqlDataReader
 
         ' "create" returns the stored number plus one and saves that value. Any other mode returns
-        ' the last number issued. With stored 41, create gives suffix "-42" and stores 42.
+        ' the last number issued. With stored 41, create gives suffix "-42" and stores 42. The one
+        ' UPDATE advances the counter and returns the new number, so no two calls get the same one.
         If pstrMode = "create" Then
-            lstrSQL = "SELECT ISNULL(invSuffix,'') AS invSuffix , ISNULL(invIncreamentNo,0)+1 AS invIncreamentNo " & _
-                   "FROM INVNUMBER WHERE invFinYearNofk = " & pintFinYrId
+            lstrSQL = "UPDATE INVNUMBER SET invIncreamentNo = ISNULL(invIncreamentNo,0)+1 " & _
+                   "OUTPUT ISNULL(inserted.invSuffix,'') AS invSuffix , inserted.invIncreamentNo " & _
+                   "WHERE invFinYearNofk = " & pintFinYrId
             ldrstr = RunSQLReturnDR(lstrSQL)
 
             If ldrstr.Read() Then
                 Illb_Code = ldrstr.Item("invSuffix") & "-"
                 Illb_Code = Illb_Code & Convert.ToString(ldrstr.Item("invIncreamentNo"))
-
-                ' The counter is only advanced when a row exists for the year, so it matches the
-                ' number just returned.
-                RunSQL("UPDATE INVNUMBER SET invIncreamentNo = ISNULL(invIncreamentNo,0)+1" & _
-                       " WHERE invFinYearNofk = " & pintFinYrId)
             End If
 
         Else
@@ -77,6 +75,7 @@ Public Class CommonFunction
                 Illb_Code = Illb_Code & Convert.ToString(ldrstr.Item("invIncreamentNo"))
             End If
         End If
+        ldrstr.Close()
 
         ' With no INVNUMBER row for the year, this is Nothing.
         Return Illb_Code

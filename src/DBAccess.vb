@@ -22,7 +22,8 @@ Public Class DBAccess
             'Opens the connection
             ret_conn.Open()
         Catch e As Exception
-            'Ignores any issue with the connection creation
+            'Passes any issue with the connection creation on to the caller
+            Throw
         End Try
         Return ret_conn
     End Function
@@ -59,7 +60,12 @@ Public Class DBAccess
 
         'creates the DataReader object and returns the output
         Dim DR As SqlDataReader 'SQLDataReader object
-        DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            CloseConnection(cn)
+            Throw
+        End Try
         cmd.Dispose()
         Return DR
     End Function
@@ -71,7 +77,12 @@ Public Class DBAccess
 
         'creates the DataReader object and returns the output
         Dim DR As SqlDataReader 'SQLDataReader object
-        DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            CloseConnection(cn)
+            Throw
+        End Try
         cmd.Dispose()
         Return DR
     End Function
@@ -137,9 +148,12 @@ Public Class DBAccess
         Dim cmd As New SqlCommand(strSP, cn)
         cmd.CommandType = CommandType.StoredProcedure
 
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
-        CloseConnection(cn)
+        Try
+            cmd.ExecuteNonQuery()
+        Finally
+            cmd.Dispose()
+            CloseConnection(cn)
+        End Try
     End Function
 
     Public Function RunSP(ByVal strSP As String, ByVal ParamArray commandParameters() As SqlParameter) As Object
@@ -154,9 +168,12 @@ Public Class DBAccess
             param.Direction = ParameterDirection.Input
         Next
 
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
-        CloseConnection(cn)
+        Try
+            cmd.ExecuteNonQuery()
+        Finally
+            cmd.Dispose()
+            CloseConnection(cn)
+        End Try
     End Function
 
     'run SP and return a dataset
@@ -173,8 +190,11 @@ Public Class DBAccess
             param.Direction = ParameterDirection.Input
         Next
         'fill the dataset and return
-        da.Fill(ds)
-        CloseConnection(cn)
+        Try
+            da.Fill(ds)
+        Finally
+            CloseConnection(cn)
+        End Try
         da.Dispose()
         Return ds
     End Function
@@ -183,7 +203,12 @@ Public Class DBAccess
         Dim cn As SqlConnection = OpenConnection()
         Dim cmd As New SqlCommand(strSQL, cn)
         Dim DR As SqlDataReader
-        DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            CloseConnection(cn)
+            Throw
+        End Try
         cmd.Dispose()
         Return DR
     End Function
@@ -193,8 +218,11 @@ Public Class DBAccess
         Dim DA As SqlDataAdapter
         Dim DS As New DataSet()
         DA = New SqlDataAdapter(strSQL, cn)
-        DA.Fill(DS, "dsIdentity")
-        CloseConnection(cn)
+        Try
+            DA.Fill(DS, "dsIdentity")
+        Finally
+            CloseConnection(cn)
+        End Try
         DA.Dispose()
         Return DS
     End Function
@@ -259,7 +287,7 @@ Public Class DBAccess
 
                 cmd.Dispose()
             Catch ex As Exception
-
+                Throw
             End Try
         Finally
             CloseConnection(cn)
@@ -307,7 +335,7 @@ Public Class DBAccess
                 cmd.ExecuteNonQuery()
                 cmd.Dispose()
             Catch ex As Exception
-
+                Throw
             End Try
         Finally
             CloseConnection(cn)
@@ -332,7 +360,12 @@ Public Class DBAccess
         Dim cn As SqlConnection = OpenConnection()
         Dim cmd As New SqlCommand(strSQL, cn)
         Dim DR As SqlDataReader
-        DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            DR = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            CloseConnection(cn)
+            Throw
+        End Try
         cmd.Dispose()
         Return DR
     End Function

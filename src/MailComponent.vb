@@ -132,6 +132,9 @@ Public Class MailComponent
             appPath = AppDomain.CurrentDomain.BaseDirectory
         End If
 
+        ' Each call reports only its own outcome.
+        MailError = ""
+        MailSuccess = False
         Try
             SmtpMail.SmtpServer = mailServer
             Dim newMessage As New MailMessage()
@@ -170,6 +173,8 @@ Public Class MailComponent
                 Next
             Catch exp As Exception
                 MailError = "Mail Attachment Problem Occured."
+                ' The mail is not sent without all of its attachments.
+                Exit Function
             End Try
             newMessage.BodyFormat = MailFormat.Html
             SmtpMail.Send(newMessage)
@@ -178,9 +183,8 @@ Public Class MailComponent
             mailDocs = Nothing
             MailSuccess = True
         Catch ex As Exception
-            ' Every failure, including server errors, is reported with this text. MailSuccess
-            ' keeps its earlier value.
-            MailError = "Invalid Email Id"
+            ' The failure's own text, e.g. the server's refusal, and MailSuccess stays False.
+            MailError = ex.Message
         End Try
 
 

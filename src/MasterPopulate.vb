@@ -615,9 +615,11 @@ Public Class MasterPopulate : Inherits DBAccess
 
             Dim dssql As new DataSet
             Dim dasql as new SqlDataAdapter(strSQL, objSqlConnection)
-            dasql.Fill(dssql)
-
-            CloseConnection(objSqlConnection)
+            Try
+                dasql.Fill(dssql)
+            Finally
+                CloseConnection(objSqlConnection)
+            End Try
             dasql.Dispose
             return dssql
         Catch ex As Exception

@@ -33,6 +33,10 @@ Public Class CommonFunctionDatabaseTests
     Public Sub WritesAnAmountInWords()
         Dim page = PageHost.Open(Of CommonFunction)("Company")
         Assert.Equal("One Thousand Two Hundred Thirty Four And 50/100", page.Return_Words("1234.5"))
+        ' With one pooled connection, a call that keeps it makes the next one time out.
+        Dim onePool = PageHost.Open(Of CommonFunction)("Company;Max Pool Size=1;Connect Timeout=1")
+        Assert.Equal("Five", onePool.Return_Words("5"))
+        Assert.Equal("Five", onePool.Return_Words("5"))
     End Sub
 
     <Fact>
@@ -41,5 +45,12 @@ Public Class CommonFunctionDatabaseTests
         Assert.Equal("INV-42", page.Return_InvoiceNo(2, "create"))
         Assert.Equal("INV-42", page.Return_InvoiceNo(2, "view"))
         Assert.Null(page.Return_InvoiceNo(9, "create"))
+        Dim onePool = PageHost.Open(Of CommonFunction)("Company;Max Pool Size=1;Connect Timeout=1")
+        Assert.Equal("INV-42", onePool.Return_InvoiceNo(2, "view"))
+        Assert.Equal("INV-43", onePool.Return_InvoiceNo(2, "create"))
+        ' Requests at the same time, each on its own page, get numbers of their own.
+        Dim pages = Enumerable.Range(0, 8).Select(Function(i) PageHost.Open(Of CommonFunction)("Company")).ToList()
+        Dim numbers = pages.AsParallel().WithDegreeOfParallelism(8).Select(Function(p) p.Return_InvoiceNo(2, "create")).ToList()
+        Assert.Equal("INV-44 INV-45 INV-46 INV-47 INV-48 INV-49 INV-50 INV-51", String.Join(" ", numbers.OrderBy(Function(n) n.Length).ThenBy(Function(n) n)))
     End Sub
 End Class

@@ -64,6 +64,8 @@ Public Class DBAccessTests
         Assert.Equal("O'Brien & Co", Names(page.RunSQLReturnDR("SELECT Name FROM Customer WHERE CustomerId = 9 AND City = 'Goa'")))
         page.RunSQLUpdate("Customer", New ArrayList From {New With {.Name = "City", .Value = "Delhi"}}, New ArrayList From {New With {.Name = "CustomerId", .Value = 9}, New With {.Name = "Name", .Value = "O'Brien & Co"}})
         Assert.Equal(1, page.RunSQLReturnRecordCount("SELECT COUNT(*) FROM Customer WHERE CustomerId = 9 AND City = 'Delhi'"))
+        Assert.Throws(Of SqlException)(Sub() page.RunSQLInsert("Customer", New ArrayList From {New With {.Name = "Town", .Value = "Goa"}}))
+        Assert.Throws(Of SqlException)(Sub() page.RunSQLUpdate("Customer", New ArrayList From {New With {.Name = "Town", .Value = "Goa"}}, New ArrayList From {New With {.Name = "CustomerId", .Value = 9}}))
     End Sub
 
     <Fact>

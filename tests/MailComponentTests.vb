@@ -26,6 +26,13 @@ Public Class MailComponentTests
         Dim log = File.ReadAllText(Environment.GetEnvironmentVariable("SMTP_LOG"))
         Assert.Contains("Subject: " & subject, log)
         Assert.Contains("invoice.txt", log)
+        ' A missing attachment keeps the whole mail back.
+        Dim incomplete = NewMail(subject & " again")
+        incomplete.MailAttachments.Add("missing.txt")
+        incomplete.SendMail()
+        Assert.Equal("False", incomplete.MailSuccess)
+        Assert.Equal("Mail Attachment Problem Occured.", incomplete.MailError)
+        Assert.DoesNotContain(subject & " again", File.ReadAllText(Environment.GetEnvironmentVariable("SMTP_LOG")))
     End Sub
 
     <Fact>
@@ -47,7 +54,7 @@ Public Class MailComponentTests
         Try
             mail.SendMail()
             Assert.Equal("False", mail.MailSuccess)
-            Assert.Equal("Invalid Email Id", mail.MailError)
+            Assert.Equal("Connection refused", mail.MailError)
         Finally
             settings("EmailServer") = server
         End Try

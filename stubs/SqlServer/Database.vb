@@ -86,6 +86,9 @@ Public Class Database
     Private Function Execute(ByVal statement As String, ByVal variables As Dictionary(Of String, Object)) As Result
         Dim assign = Regex.Match(statement, "^\s*SELECT\s+@(\w+)\s*=(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If assign.Success Then statement = "SELECT " & assign.Groups(2).Value
+        ' UPDATE ... OUTPUT inserted.column ... WHERE ...: SQLite returns the new values by RETURNING.
+        Dim output = Regex.Match(statement, "^(\s*UPDATE\b.*?)\bOUTPUT\b(.*?)\b(WHERE\b.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        If output.Success Then statement = output.Groups(1).Value & output.Groups(3).Value & " RETURNING " & Regex.Replace(output.Groups(2).Value, "\binserted\.", "", RegexOptions.IgnoreCase)
         Dim result As New Result
         Using command As New SqliteCommand(Translate(statement), connection)
             If variables IsNot Nothing Then
