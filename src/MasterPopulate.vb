@@ -27,7 +27,6 @@ Public Class MasterPopulate : Inherits DBAccess
             ' Doubling single quotes keeps acc_type inside the string literal. % and _ in it still
             ' act as LIKE wildcards, and a match anywhere in ParentGrpType counts.
             strSql = "select * from LedgerTypeMaster where ParentGrpType like '%" & Replace(acc_type, "'", "''") & "%' "
-            ds = new DataSet()
             ds = Me.RunSQLReturnDS(strSql)
             If ds.Tables(0).Rows.Count > 0 Then
                 With genericDropDown
@@ -406,7 +405,6 @@ Public Class MasterPopulate : Inherits DBAccess
             genericDropDown.Items.Insert(4, New ListItem("Tax4", 0))
         Catch ex As Exception
             Response.Write("Populate_Tax_Register - " & ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -437,7 +435,6 @@ Public Class MasterPopulate : Inherits DBAccess
             ds = Nothing
         Catch ex As Exception
             Response.Write("Populate_Account - " & ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -463,7 +460,6 @@ Public Class MasterPopulate : Inherits DBAccess
             ds = Nothing
         Catch ex As Exception
             Response.Write("Populate_AccountForPmtRcpt - " & ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -488,7 +484,6 @@ Public Class MasterPopulate : Inherits DBAccess
             ds = Nothing
         Catch ex As Exception
             Response.Write("Populate_Account - " & ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -513,7 +508,6 @@ Public Class MasterPopulate : Inherits DBAccess
             ds = Nothing
         Catch ex As Exception
             Response.Write("Populate_BankAccount - " & ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -536,7 +530,6 @@ Public Class MasterPopulate : Inherits DBAccess
             ds = Nothing
         Catch ex As Exception
             Response.Write("Populate_CashAccount - " & ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -567,7 +560,6 @@ Public Class MasterPopulate : Inherits DBAccess
         Catch ex As Exception
             Response.Write("Populate_Item - " & ex.ToString())
 
-        Finally
         End Try
     End Sub
 
@@ -594,7 +586,6 @@ Public Class MasterPopulate : Inherits DBAccess
 
         Catch ex As Exception
             Response.Write(ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -606,7 +597,7 @@ Public Class MasterPopulate : Inherits DBAccess
     ''' </summary>
     Public Function useRMCS(ByVal strSQL as String) as DataSet
         Try
-            Dim strConString As Object
+            Dim strConString As String
             ' "RMCS" is appended to the configured connection string as text, so that setting must
             ' form a full connection string once "RMCS" is added.
             strConString = ConfigurationSettings.AppSettings("ConnectionString") & "RMCS"
@@ -650,7 +641,6 @@ Public Class MasterPopulate : Inherits DBAccess
             genericDropDown.Items.Insert(12, New ListItem("March", 3))
         Catch ex As Exception
             Response.Write(ex.ToString())
-        Finally
         End Try
     End Sub
 
@@ -708,7 +698,6 @@ Public Class MasterPopulate : Inherits DBAccess
             End If
 
         Catch ex As Exception
-        Finally
         End Try
     End Sub
 #End Region
@@ -723,7 +712,6 @@ Public Class MasterPopulate : Inherits DBAccess
             Next
         Catch ex As Exception
             Response.Write(ex.ToString())
-        Finally
         End Try
     End Sub
 
