@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports System.Collections
-Imports System.Data.OleDb
 Imports System.Configuration
 Imports System.Web
 
@@ -107,7 +106,6 @@ Public Class DBAccess
             cmd.ExecuteNonQuery()
             result = CInt(cmd.Parameters("@Success").Value)
             cmd.Dispose()
-            CloseConnection(cn)
         Finally
             CloseConnection(cn)
         End Try
@@ -135,7 +133,6 @@ Public Class DBAccess
             cmd.ExecuteNonQuery()
             result = CStr(cmd.Parameters("@Success").Value)
             cmd.Dispose()
-            CloseConnection(cn)
         Finally
             CloseConnection(cn)
         End Try
@@ -246,8 +243,6 @@ Public Class DBAccess
             Dim cmd As SqlCommand
             Dim arg As Object
             Try
-                cmd = New SqlCommand
-
                 'Fill the SQL string with the names for update.
                 strsql = "Update " & TableName & " Set "
                 For i = 0 To args.Count - 1
@@ -302,8 +297,6 @@ Public Class DBAccess
             Dim cmd As SqlCommand
             Dim arg As Object
             Try
-                cmd = New SqlCommand
-
                 'Fill the SQL string with the names for insert.
                 strsql = "Insert into " & TableName & "("
                 For i = 0 To args.Count - 1
