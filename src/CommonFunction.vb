@@ -10,10 +10,6 @@ Imports System.Web
 Public Class CommonFunction
     Inherits MasterPopulate
 
-    Dim sql As String
-    Dim ds As DataSet
-    Dim dr As SqlDataReader
-
     Public Function ReturnData(ByVal CompanyName As String, ByVal InvoiceNo As String, ByVal finYearId As String, ByVal Cmp_Id As String, ByVal callType As String) As DataSet
 
         ' Any error from the stored procedure is swallowed and Nothing is returned, so callers
@@ -36,20 +32,20 @@ Public Class CommonFunction
         ' CDec rejects non-numeric text before the query runs. Invariant formatting keeps a dot
         ' separator in the SQL, e.g. 1234.5.
         Dim sql As String = "SELECT dbo.fn_Proper_Case(dbo.fn_Number_To_Words(" & CDec(tot).ToString(System.Globalization.CultureInfo.InvariantCulture) & " ))"
-        Dim c As String = ""
+        Dim words As String = ""
         drw = RunSQLReturnDR(sql)
         ' With no row, the result is an empty string.
         If drw.Read() Then
-            c = drw.Item(0).ToString()
+            words = drw.Item(0).ToString()
         End If
         drw.Close()
-        Return c
+        Return words
     End Function
 
     Public Function Return_InvoiceNo(ByVal pintFinYrId As Integer, ByVal pstrMode As String) As String
         Dim lstrSQL As String
-        Dim Illb_Code As String
-        Dim ldrstr As SqlDataReader
+        Dim lstrInvoiceNo As String
+        Dim ldrInvoice As SqlDataReader
 
         ' "create" returns the stored number plus one and saves that value. Any other mode returns
         ' the last number issued. With stored 41, create gives suffix "-42" and stores 42. The one
@@ -58,27 +54,27 @@ Public Class CommonFunction
             lstrSQL = "UPDATE INVNUMBER SET invIncreamentNo = ISNULL(invIncreamentNo,0)+1 " & _
                    "OUTPUT ISNULL(inserted.invSuffix,'') AS invSuffix , inserted.invIncreamentNo " & _
                    "WHERE invFinYearNofk = " & pintFinYrId
-            ldrstr = RunSQLReturnDR(lstrSQL)
+            ldrInvoice = RunSQLReturnDR(lstrSQL)
 
-            If ldrstr.Read() Then
-                Illb_Code = ldrstr.Item("invSuffix") & "-"
-                Illb_Code = Illb_Code & Convert.ToString(ldrstr.Item("invIncreamentNo"))
+            If ldrInvoice.Read() Then
+                lstrInvoiceNo = ldrInvoice.Item("invSuffix") & "-"
+                lstrInvoiceNo = lstrInvoiceNo & Convert.ToString(ldrInvoice.Item("invIncreamentNo"))
             End If
 
         Else
             lstrSQL = "SELECT ISNULL(invSuffix,'') AS invSuffix , ISNULL(invIncreamentNo,0) AS invIncreamentNo " & _
                "FROM INVNUMBER WHERE invFinYearNofk = " & pintFinYrId
-            ldrstr = RunSQLReturnDR(lstrSQL)
+            ldrInvoice = RunSQLReturnDR(lstrSQL)
 
-            If ldrstr.Read() Then
-                Illb_Code = ldrstr.Item("invSuffix") & "-"
-                Illb_Code = Illb_Code & Convert.ToString(ldrstr.Item("invIncreamentNo"))
+            If ldrInvoice.Read() Then
+                lstrInvoiceNo = ldrInvoice.Item("invSuffix") & "-"
+                lstrInvoiceNo = lstrInvoiceNo & Convert.ToString(ldrInvoice.Item("invIncreamentNo"))
             End If
         End If
-        ldrstr.Close()
+        ldrInvoice.Close()
 
         ' With no INVNUMBER row for the year, this is Nothing.
-        Return Illb_Code
+        Return lstrInvoiceNo
     End Function
 
     ''' <summary>
@@ -123,7 +119,7 @@ Public Class CommonFunction
     ''' April–March financial year. 15 Nov 2023 gives 20231130, and 10 Jan 2023 gives 20240131.
     ''' </summary>
     Public Function returnEndDateString(ByVal strDate As String) As String
-        Dim monthStr2 As String
+        Dim endDate As String
         Dim newDate As Date
         Dim mm As String
         If strDate = "" Then
@@ -143,22 +139,22 @@ Public Class CommonFunction
             End If
             yy = DateAndTime.Year(newDate)
             If mm = "05" Or mm = "07" Or mm = "08" Or mm = "10" Or mm = "12" Then
-                monthStr2 = yy & mm & "31"
+                endDate = yy & mm & "31"
             ElseIf mm = "04" Or mm = "06" Or mm = "09" Or mm = "11" Then
-                monthStr2 = yy & mm & "30"
+                endDate = yy & mm & "30"
             ElseIf mm = "01" Or mm = "03" Then
                 ' January to March fall in the following calendar year.
-                monthStr2 = (Int(yy) + 1) & mm & "31"
+                endDate = (Int(yy) + 1) & mm & "31"
             ElseIf mm = "02" Then
                 ' Any year divisible by 4 is treated as a leap year. February 2023 gives 20240229.
                 If ((Int(yy) + 1) Mod 4 = 0) Then
-                    monthStr2 = (Int(yy) + 1) & mm & "29"
+                    endDate = (Int(yy) + 1) & mm & "29"
                 Else
-                    monthStr2 = (Int(yy) + 1) & mm & "28"
+                    endDate = (Int(yy) + 1) & mm & "28"
                 End If
             End If
 
-            returnEndDateString = monthStr2
+            returnEndDateString = endDate
         End If
     End Function
 End Class
